@@ -860,6 +860,7 @@ Partial Public Class frm_zTorikomiw
 
         'DataGridTableStyleをDataGridに設定する
 
+        DG_Zousyo.TableStyles.Clear()
         DG_Zousyo.TableStyles.Add(tblStyle)
 
         'キャプションを非表示にする

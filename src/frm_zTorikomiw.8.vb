@@ -251,7 +251,17 @@ Partial Public Class frm_zTorikomiw
 
 #Region "ｸﾘｯｸｲﾍﾞﾝﾄ"
     Private Sub but_Path_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles but_Path.Click
-
+        Dim dlgPath As New OpenFileDialog()
+        dlgPath.Title = "取込み先のデータベースを選択してください"
+        If dlgPath.ShowDialog() = Windows.Forms.DialogResult.Cancel Then Exit Sub
+        lbl_Path.Text = dlgPath.FileName
+        If SerchPath(MC.Str.GetServerConnection() & "AttachDbFilename=" & lbl_Path.Text & ";") = True Then
+            Connection = MC.Str.GetServerConnection() & "AttachDbFilename=" & lbl_Path.Text & ";"
+            zCreate()
+            but_Path.Enabled = False
+        Else
+            MessageBox.Show("スクールプロデータベースに接続出来ません", "ｴﾗｰ", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
     End Sub
 #End Region 'ｸﾘｯｸｲﾍﾞﾝﾄ
 
@@ -532,6 +542,7 @@ Partial Public Class frm_zTorikomiw
         tblDaityou.AcceptChanges()
         Ketugou_F = False
         chk_ketugou.Checked = True
+        chk_ketugou_Click(chk_ketugou, EventArgs.Empty)
         For I = 0 To tblDaityou.Columns.Count - 1
             ' The required column is matched by its Caption, not its ColumnName.
             If tblDaityou.Columns(I).Caption = "登録番号" Then

@@ -103,6 +103,7 @@ Module Str
     Public Function GetKanendo_Path() As ArrayList
         Dim DBARR As New ArrayList, NoARR As New ArrayList
         Dim ALL_PATH As String = SeverPath & "\Database"
+        GetAllFiles(ALL_PATH, "sp_dbv50_old*", DBARR)
         Return DBARR
     End Function
 
