@@ -276,7 +276,12 @@ Module SqlServer
     ' The value as SQLite stores it (integer, real or text), whatever the column's declared type.
     Private Function RawValue(ByVal r As SqliteDataReader, ByVal i As Integer) As Object
         If r.IsDBNull(i) Then Return DBNull.Value
-        Dim value As Object = r.GetValue(i)
+        Dim value As Object
+        Try
+            value = r.GetValue(i)
+        Catch ex As FormatException
+            Return r.GetString(i)
+        End Try
         If TypeOf value Is Long OrElse TypeOf value Is Integer OrElse TypeOf value Is Double OrElse TypeOf value Is String Then Return value
         If TypeOf value Is Boolean Then Return If(CBool(value), 1L, 0L)
         Return Convert.ToString(value, Globalization.CultureInfo.InvariantCulture)
