@@ -8,7 +8,7 @@ Public Class WizardTests
         Db.Reset()
     End Sub
 
-    Private Shared Function Private_(ByVal f As frm_zTorikomiw, ByVal name As String) As Object
+    Private Shared Function PrivateMember(ByVal f As frm_zTorikomiw, ByVal name As String) As Object
         Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Dim m = GetType(frm_zTorikomiw).GetMethod(name, flags)
         If m IsNot Nothing Then Return m.Invoke(f, Nothing)
@@ -282,14 +282,14 @@ Public Class WizardTests
     Public Sub MAX_TourokuNo_and_M_ID_read_the_tables_and_report_a_failing_statement()
         User.Run(Sub(u)
                      Dim f = Started(u, Three)
-                     Assert.Equal(0L, Private_(f, "MAX_TourokuNo"))
-                     Assert.Equal(1, Private_(f, "M_ID"))
+                     Assert.Equal(0L, PrivateMember(f, "MAX_TourokuNo"))
+                     Assert.Equal(1, PrivateMember(f, "M_ID"))
                      Db.Exec("INSERT INTO Ｔ＿図書 (ID, 登録番号) VALUES (3, 120)", "INSERT INTO Ｔ＿図書詳細 (ID) VALUES (3)")
-                     Assert.Equal(120L, Private_(f, "MAX_TourokuNo"))
-                     Assert.Equal(4, Private_(f, "M_ID"))
+                     Assert.Equal(120L, PrivateMember(f, "MAX_TourokuNo"))
+                     Assert.Equal(4, PrivateMember(f, "M_ID"))
                      Db.Exec("ALTER TABLE Ｔ＿図書 RENAME TO gone")
                      Try
-                         Assert.Equal(0L, Private_(f, "MAX_TourokuNo"))
+                         Assert.Equal(0L, PrivateMember(f, "MAX_TourokuNo"))
                      Finally
                          Db.Exec("ALTER TABLE gone RENAME TO Ｔ＿図書")
                      End Try
