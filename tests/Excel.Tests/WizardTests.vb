@@ -15,6 +15,11 @@ Public Class WizardTests
         Return GetType(frm_zTorikomiw).GetField(name, flags).GetValue(f)
     End Function
 
+    ''' <summary>The program writes its logs to the desktop.</summary>
+    Private Shared Function OnDesktop(ByVal name As String) As String
+        Return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), name)
+    End Function
+
     ''' <summary>Starts the wizard as the program does and reads the file; page 1 is shown.</summary>
     Private Shared Function Started(ByVal u As User, ByVal file As String) As frm_zTorikomiw
         u.Answers(User.Pick(file))
@@ -167,7 +172,7 @@ Public Class WizardTests
 
     <Fact>
     Public Sub A_broken_rule_is_written_to_SP_ERR_1_and_stops_the_import()
-        Dim log As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "SP_ERR_1.txt")
+        Dim log As String = OnDesktop("SP_ERR_1.txt")
         File.Delete(log)
         User.Run(Sub(u)
                      Dim f = Started(u, Three)
@@ -191,7 +196,8 @@ Public Class WizardTests
     <Fact>
     Public Sub A_number_outside_the_range_of_T＿基本情報_is_fatal()
         Db.Exec("UPDATE Ｔ＿基本情報 SET 蔵書スタート番号=1, 蔵書エンド番号=2")
-        Dim log As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "SP_ERR_1.txt")
+        Dim log As String = OnDesktop("SP_ERR_1.txt")
+        File.Delete(log)
         User.Run(Sub(u)
                      Dim f = Started(u, Three)
                      Checked(f)
@@ -208,7 +214,7 @@ Public Class WizardTests
     <InlineData(False)>
     Public Sub An_existing_number_is_updated_or_left_as_chosen(ByVal update As Boolean)
         Db.Exec("INSERT INTO Ｔ＿図書 (ID, 登録番号, 請求番号) VALUES (9, 50, '旧')", "INSERT INTO Ｔ＿図書詳細 (ID, 書名) VALUES (9, '旧')")
-        Dim log As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "SP_REPETITION.txt")
+        Dim log As String = OnDesktop("SP_REPETITION.txt")
         File.Delete(log)
         User.Run(Sub(u)
                      Dim f = Started(u, Three)
