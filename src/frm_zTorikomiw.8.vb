@@ -255,8 +255,9 @@ Partial Public Class frm_zTorikomiw
         dlgPath.Title = "取込み先のデータベースを選択してください"
         If dlgPath.ShowDialog() = Windows.Forms.DialogResult.Cancel Then Exit Sub
         lbl_Path.Text = dlgPath.FileName
-        If SerchPath(MC.Str.GetServerConnection() & "AttachDbFilename=" & lbl_Path.Text & ";") = True Then
-            Connection = MC.Str.GetServerConnection() & "AttachDbFilename=" & lbl_Path.Text & ";"
+        Dim PathConnection As String = MC.Str.GetServerConnection() & "AttachDbFilename=" & lbl_Path.Text & ";"
+        If SerchPath(PathConnection) = True Then
+            Connection = PathConnection
             zCreate()
             but_Path.Enabled = False
         Else
