@@ -662,6 +662,7 @@ Partial Public Class frm_zTorikomiw
             Exit Sub
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
+            waitDlg.Hide()
             sw.Close()
         Finally
             sw.Close()
@@ -691,7 +692,7 @@ Partial Public Class frm_zTorikomiw
             oConn.Open()
             oDataReader = oCommand.ExecuteReader()
             ' Only the first row of T＿基本情報 is used. With no rows, reading a column throws and the
-            ' empty Catch leaves all four fields unchanged.
+            ' Catch shows the error and leaves all four fields unchanged.
             oDataReader.Read()
 
             ' 前回の発行番号を設定
@@ -715,10 +716,10 @@ Partial Public Class frm_zTorikomiw
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.ToString)
         Finally
             ' oDataReader and oConn are form fields, so they are closed here, whether or not an
-            ' error was swallowed.
+            ' error was shown.
             If oDataReader IsNot Nothing Then
                 oDataReader.Close()
             End If
@@ -754,7 +755,7 @@ Partial Public Class frm_zTorikomiw
                 Panel3.Visible = False
                 btn_Back.Enabled = True
                 cmb_Koumoku.Visible = True
-                cmb_Koumoku.SetBounds(85, cmb_Koumoku.Top, LRC.Width, cmb_Koumoku.Height)
+                cmb_Koumoku.SetBounds(85, cmb_Koumoku.Top, cmb_Koumoku.Width, cmb_Koumoku.Height)
                 tblDaityou.AcceptChanges()
 
             Case 2

@@ -20,9 +20,9 @@ Partial Public Class frm_zTorikomiw
         grid = sender
         Dim H_test As DataGrid.HitTestInfo
         H_test = grid.HitTest(e.X, e.Y)
-        ' Column_No is overwritten on every mouse press and every mouse move over the grid. A
-        ' choice made in the combo therefore goes to the column last under the pointer.
-        Column_No = H_test.Column
+        ' Column_No is overwritten on every mouse press and every mouse move over a column of the
+        ' grid. A choice made in the combo therefore goes to the column last under the pointer.
+        If H_test.Column >= 0 Then Column_No = H_test.Column
 
         ' The combo is only offered while the list holds field names besides the empty entry,
         ' which is never the case in the fixed layout.
@@ -77,9 +77,9 @@ Partial Public Class frm_zTorikomiw
         grid = sender
         Dim H_test As DataGrid.HitTestInfo
         H_test = grid.HitTest(e.X, e.Y)
-        ' This assignment also runs for areas that are not columns, so Column_No follows the
-        ' pointer even where the combo is not moved.
-        Column_No = H_test.Column
+        ' Column_No follows the pointer over any column, even where the combo is not moved.
+        ' Areas that are no column leave it as it is.
+        If H_test.Column >= 0 Then Column_No = H_test.Column
 
         If cmb_Koumoku.Items.Count > 1 Then
             Select Case H_test.Type
@@ -524,12 +524,12 @@ Partial Public Class frm_zTorikomiw
                 cmb_Koumoku.Items.Remove(cmb_Koumoku.Text)
             End If
         Else
-            ' The column had no field yet, so nothing is returned to the list; only the chosen
-            ' name is taken out of it.
+            ' The column had no field yet, so nothing is returned to the list; only a chosen name
+            ' is taken out of it, never the empty entry.
             DG_Zousyos(Column_No + 1).HeaderText = cmb_Koumoku.Text
             DG_Zousyos(Column_No + 1).HeaderText = cmb_Koumoku.Text
             tblDaityou.Columns.Item(Column_No).Caption = cmb_Koumoku.Text
-            cmb_Koumoku.Items.Remove(cmb_Koumoku.Text)
+            If cmb_Koumoku.Text <> "" Then cmb_Koumoku.Items.Remove(cmb_Koumoku.Text)
         End If
     End Sub
 #End Region

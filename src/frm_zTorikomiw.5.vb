@@ -232,10 +232,9 @@ Partial Public Class frm_zTorikomiw
                     If tblDaityou.Rows(a).Item(col_登録番号) <> "" Then
                         kariKazu = tblDaityou.Rows(a).Item(col_登録番号)                             '登録番号
                         kariKazu = kariKazu.Replace("""", "")                                '文字数を数える際に"を省く
-                        ' Takes the raw cell, not the quote-stripped copy, as a Double. It labels
-                        ' this row's messages. A value that does not convert to a number throws,
-                        ' and the Catch ends the whole check.
-                        l = tblDaityou.Rows(a).Item(col_登録番号)
+                        ' Takes the quote-stripped copy as a number. It labels this row's
+                        ' messages; text that is no number is reported below.
+                        l = Val(kariKazu)
 
                         If encoding.GetByteCount(kariKazu) > 10 Then
                             ErrMsg = ErrMsg + "・「登録番号」で入力可能な文字数は、半角で10文字以内です。" & vbCrLf
@@ -249,6 +248,9 @@ Partial Public Class frm_zTorikomiw
                         ' its value.
                         If Len(kariKazu) < ZousyoStart Or ZousyoEnd < Len(kariKazu) Then
                             ErrMsg = ErrMsg + "・登録番号の入力値が違います。"
+                        End If
+                        If IsNumeric(kariKazu) = False Then
+                            ErrMsg = ErrMsg + "・「登録番号」で不正な文字が入力されています。" & vbCrLf
                         End If
                         ' ErrMsg holds only this row's errors, so any earlier error in the row
                         ' skips the range and duplicate checks. That includes an ISBN error.
@@ -401,9 +403,7 @@ Partial Public Class frm_zTorikomiw
                         tblDaityou.Rows(a).Item(col_叢書名等かな) = halfkana(tblDaityou.Rows(a).Item(col_叢書名等かな))  '半角
                         kariKazu = tblDaityou.Rows(a).Item(col_叢書名等かな)                           '叢書名かな
                         kariKazu = kariKazu.Replace("""", "")                                '文字数を数える際に"を省く
-                        ' This kana field is measured against 510 bytes, unlike the other kana
-                        ' fields, which use 255.
-                        If encoding.GetByteCount(kariKazu) > 510 Then
+                        If encoding.GetByteCount(kariKazu) > 255 Then
                             ErrMsg = ErrMsg + "・「叢書名カナ」で入力可能な文字数は、半角ｶﾀｶﾅで255文字以内です。" & vbCrLf
                         End If
                         If kariKazu <> "" Then  '半角文字のみ
@@ -547,8 +547,12 @@ Partial Public Class frm_zTorikomiw
                         kariKazu = kariKazu.Replace("""", "")                                '文字数を数える際に"を省く
                         ' Int converts the text to a number and drops the fraction, so "1980.5"
                         ' becomes "1980". The 7-byte limit therefore applies to the integer digits
-                        ' only. Text that is not a number throws, and the Catch ends the check.
-                        kariKazu = Int(kariKazu)                                                      '&などが入っていたらとる
+                        ' only. Text that is not a number is reported as a row error.
+                        If IsNumeric(kariKazu) = False Then
+                            ErrMsg = ErrMsg + "・「本体価格」で不正な文字が入力されています。" & vbCrLf
+                        Else
+                            kariKazu = Int(kariKazu)                                                      '&などが入っていたらとる
+                        End If
                         If encoding.GetByteCount(kariKazu) > 7 Then
                             ErrMsg = ErrMsg + "・「本体価格」で入力可能な文字数は、半角7文字以内です。" & vbCrLf
                         End If
@@ -630,8 +634,12 @@ Partial Public Class frm_zTorikomiw
                         kariKazu = tblDaityou.Rows(a).Item(col_価格)                         '価格
                         kariKazu = kariKazu.Replace("""", "")                                '文字数を数える際に"を省く
                         ' Same conversion as the body price. Fractions are dropped and non-numeric
-                        ' text ends the check through the Catch.
-                        kariKazu = Int(kariKazu)                                                      '&などが入っていたらとる
+                        ' text is reported as a row error.
+                        If IsNumeric(kariKazu) = False Then
+                            ErrMsg = ErrMsg + "・「受入価格」で不正な文字が入力されています。" & vbCrLf
+                        Else
+                            kariKazu = Int(kariKazu)                                                      '&などが入っていたらとる
+                        End If
                         If encoding.GetByteCount(kariKazu) > 7 Then
                             ErrMsg = ErrMsg + "・「受入価格」で入力可能な文字数は、半角7文字以内です。" & vbCrLf
                         End If

@@ -56,7 +56,7 @@ Partial Public Class frm_zTorikomiw
 TS_END:
     End Function
     ''' <summary>
-    ''' Returns the ID of the first matching row, or "0" if there is none. On error it returns "2"
+    ''' Returns the ID of the first matching row, or "0" if there is none. On error it returns "-1"
     ''' and, unlike the other lookups, leaves the connection open.
     ''' </summary>
     Private Function TosyoID(ByVal IN_登録番号 As String) As String
@@ -80,7 +80,7 @@ TS_END:
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
             If Not oDataReader Is Nothing Then oDataReader.Close()
-            TosyoID = "2"
+            TosyoID = "-1"
             GoTo TS_END
         Finally
             If Not oDataReader Is Nothing Then oDataReader.Close()
@@ -114,7 +114,7 @@ TS_END:
             MessageBox.Show(ex.ToString)
             If Not oDataReader Is Nothing Then oDataReader.Close()
             oConn.Close()
-            ZousyoISBNJyuufuku = "2"
+            ZousyoISBNJyuufuku = "-1"
             GoTo TS_END
         Finally
             If Not oDataReader Is Nothing Then oDataReader.Close()
@@ -158,7 +158,7 @@ TS_END:
 
         ElseIf Len(ZousyoISBN13) = 12 Then
 
-            ZISBN = ZousyoISBN13
+            ZISBN = ZousyoISBN13 & checkDe(ZousyoISBN13)
             ZousyoISBN13 = Format(CDbl(ZISBN), "###-#-######-##-#")
 
         ElseIf Len(ZousyoISBN13) = 13 Then
@@ -187,7 +187,7 @@ TS_END:
             MessageBox.Show(ex.ToString)
             If Not oDataReader Is Nothing Then oDataReader.Close()
             oConn.Close()
-            ZousyoISBNID = "2"
+            ZousyoISBNID = "-1"
             GoTo TS_END
         Finally
             If Not oDataReader Is Nothing Then oDataReader.Close()
@@ -198,7 +198,7 @@ TS_END:
     End Function
     ''' <summary>
     ''' Finds the first row whose title matches exactly and returns its ID, "0" if none matches, or
-    ''' "2" after an error.
+    ''' "-1" after an error.
     ''' </summary>
     Private Function ZousyoSyomeiJyuufuku(ByVal IN_Syomei As String) As String
         Dim MySQL As String
@@ -222,7 +222,7 @@ TS_END:
             MessageBox.Show(ex.ToString)
             If Not oDataReader Is Nothing Then oDataReader.Close()
             oConn.Close()
-            ZousyoSyomeiJyuufuku = "2"
+            ZousyoSyomeiJyuufuku = "-1"
             GoTo TS_END
         Finally
             If Not oDataReader Is Nothing Then oDataReader.Close()
@@ -254,7 +254,7 @@ TS_END:
             MessageBox.Show(ex.ToString)
             If Not oDataReader Is Nothing Then oDataReader.Close()
             oConn.Close()
-            ZousyoSyomeiID = "2"
+            ZousyoSyomeiID = "-1"
             GoTo TS_END
         Finally
             If Not oDataReader Is Nothing Then oDataReader.Close()

@@ -869,8 +869,8 @@ Partial Public Class frm_zTorikomiw
                                 sqlql.ExecuteNonQuery()
 
                                 Set_Insert1 = "INSERT INTO Ｔ＿図書詳細 ("
-                                Set_Insert1 = Set_Insert1 + ins_SQL2 + ",ID) VALUES("
-                                Set_Insert1 = Set_Insert1 + wk_SQL2 + "," & Max_ID & ")"
+                                Set_Insert1 = Set_Insert1 + If(ins_SQL2 = "", "", ins_SQL2 + ",") + "ID) VALUES("
+                                Set_Insert1 = Set_Insert1 + If(wk_SQL2 = "", "", wk_SQL2 + ",") & Max_ID & ")"
                                 sqlql.CommandText = Set_Insert1
                                 sqlql.ExecuteNonQuery()
                             End If

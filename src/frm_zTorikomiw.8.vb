@@ -319,7 +319,7 @@ Partial Public Class frm_zTorikomiw
         '引用符は自動的に取り除かれる
 
         ' 「ストリームの」初期化を行う
-        Dim sr As New _
+        Using sr As New _
             Microsoft.VisualBasic.FileIO.TextFieldParser( _
             fileName, System.Text.Encoding.GetEncoding("shift_jis"))
         sr.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited
@@ -371,7 +371,7 @@ Partial Public Class frm_zTorikomiw
             Next
             dt.Rows.Add(dr)
         End While
-
+        End Using
     End Sub
 #End Region 'CSV読込
 
@@ -519,8 +519,8 @@ Partial Public Class frm_zTorikomiw
             End If
         End Try
 
-        ' wNext runs whether or not the connection succeeded.
-        wNext()
+        ' wNext runs only when the connection succeeded and a file was picked.
+        If sFlg = True And Not IsDisposed Then wNext()
     End Sub
 #End Region  '[次へ]ボタン
 
@@ -539,7 +539,7 @@ Partial Public Class frm_zTorikomiw
         btn_Back.Enabled = True
         cmb_Koumoku.Visible = True
         cmb_Koumoku.SetBounds(85, cmb_Koumoku.Top, _
-                              Rect.Width, cmb_Koumoku.Height)
+                              cmb_Koumoku.Width, cmb_Koumoku.Height)
         tblDaityou.AcceptChanges()
         Ketugou_F = False
         chk_ketugou.Checked = True

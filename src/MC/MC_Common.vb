@@ -348,7 +348,8 @@ Module Str
         Dim nPos As Integer
         nPos = sTkDate.IndexOf("/", 0)
         If nPos = -1 Then
-            ' Without a slash the input must have at least eight characters, or Substring throws.
+            ' Without a slash the input needs eight characters; shorter text is no date.
+            If sTkDate.Length < 8 Then Return ""
             sTkDate = sTkDate.Substring(0, 4) + "/" + sTkDate.Substring(4, 2) + "/" + sTkDate.Substring(6, 2)
             If IsDate(sTkDate) = True Then
                 Dim dt As DateTime = DateTime.Parse(sTkDate)
@@ -410,10 +411,13 @@ Module Str
         End If
     End Sub
     ''' <summary>
-    ''' Same as To_Upper but lower-cases the letter, and it has no MaxLength check.
+    ''' Same as To_Upper but lower-cases the letter.
     ''' </summary>
     Public Sub To_Lower(ByVal obj As ComboBox, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         If obj.DropDownStyle = ComboBoxStyle.DropDownList Then Exit Sub
+        If obj.Text.Length >= obj.MaxLength Then
+            If obj.MaxLength <> 0 Then Exit Sub
+        End If
         Dim c As String = e.KeyChar.ToString.ToLower
         If c >= "a" And c <= "z" Then
             e.Handled = True

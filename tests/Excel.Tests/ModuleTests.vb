@@ -87,6 +87,7 @@ Public Class ModuleTests
         Assert.Equal("20150301", MC.Str.convertSlash("2015/3/1"))
         Assert.Equal("", MC.Str.convertSlash("20151301"))
         Assert.Equal("", MC.Str.convertSlash(""))
+        Assert.Equal("", MC.Str.convertSlash("2701011"))
         Assert.Equal("平成01年01月08日", MC.Str.GetWareki(New DateTime(1989, 1, 8)))
     End Sub
 

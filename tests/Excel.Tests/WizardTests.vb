@@ -77,6 +77,10 @@ Public Class WizardTests
                      Dim f As New frm_zTorikomiw
                      f.Show()
                      Assert.True(f.IsDisposed)
+                     f = Started(u, Three)
+                     u.Answers(User.Cancel)
+                     f.btn_Torikomi.PerformClick()
+                     Assert.True(f.IsDisposed)
                  End Sub)
     End Sub
 
@@ -101,6 +105,7 @@ Public Class WizardTests
                      Assert.False(f.btn_Back.Enabled)
                      f.btn_Next.PerformClick()
                      Assert.True(f.Panel2.Visible)
+                     Assert.NotEqual(0, f.cmb_Koumoku.Width)
                      f.btn_Back.PerformClick()
                      Assert.True(f.Panel1.Visible)
                      Checked(f)
@@ -137,6 +142,11 @@ Public Class WizardTests
                      User.Raise(f.cmb_Koumoku, "OnSelectionChangeCommitted", EventArgs.Empty)
                      Assert.Equal("", captions()(3))
                      Assert.Contains("登録番号", f.cmb_Koumoku.Items.Cast(Of String))
+                     ' A press where no column is keeps the combo on the column it was put over.
+                     User.Raise(f.DG_Zousyo, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, f.DG_Zousyo.Width \ 2, f.DG_Zousyo.Height \ 2, 0))
+                     f.cmb_Koumoku.SelectedItem = "受入日"
+                     User.Raise(f.cmb_Koumoku, "OnSelectionChangeCommitted", EventArgs.Empty)
+                     Assert.Equal("受入日", captions()(3))
 
                      f.btn_Next.PerformClick()
                      Assert.Equal({"必須項目の「登録番号」が指定されていません。"}, u.Messages)
@@ -180,6 +190,8 @@ Public Class WizardTests
                      f.tblDaityou.Rows(1)(0) = "４１２"
                      f.tblDaityou.Rows(1)(31) = "yes"
                      f.tblDaityou.Rows(2)(2) = "someday"
+                     f.tblDaityou.Rows(0)(19) = "未定"
+                     f.tblDaityou.Rows(1)(25) = "free"
                      Checked(f)
                      Assert.False(f.btn_Next.Visible)
                      Assert.False(f.btn_Back.Visible)
@@ -189,6 +201,8 @@ Public Class WizardTests
         Assert.Contains("1    1行目" & vbCrLf & "・「出版年」で入力可能な文字数は、半角4文字以内です。", text)
         Assert.Contains("・「ISBN」に全角文字が入力されています。", text)
         Assert.Contains("・「除籍本」で不正な文字が入力されています。", text)
+        Assert.Contains("・「本体価格」で不正な文字が入力されています。", text)
+        Assert.Contains("・「受入価格」で不正な文字が入力されています。", text)
         Assert.DoesNotContain("3行目", text)
         Assert.Empty(Db.Query("SELECT ID FROM Ｔ＿図書").Rows)
     End Sub
@@ -254,9 +268,41 @@ Public Class WizardTests
                      u.Answers(User.Pick(Three), User.Ok)
                      f.btn_Torikomi.PerformClick()
                      Assert.Equal({"取り込みが終了しました。"}, u.Messages)
+                     Assert.NotEqual(0, f.cmb_Koumoku.Width)
                  End Sub)
         Assert.Equal(3, Db.Query("SELECT ID FROM Ｔ＿図書").Rows.Count)
         Assert.Equal(3, Db.Query("SELECT ID FROM Ｔ＿図書詳細").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub 取込_without_the_database_offers_参照_and_imports_nothing()
+        User.Run(Sub(u)
+                     Dim f = Started(u, Three)
+                     Using Db.Moved(Path.Combine(Server.DataDir, "away.mdf"))
+                         f.btn_Torikomi.PerformClick()
+                     End Using
+                     Assert.Equal({CannotConnect}, u.Messages)
+                     Assert.False(f.IsDisposed)
+                     Assert.True(f.but_Path.Enabled)
+                 End Sub)
+        Assert.Empty(Db.Query("SELECT ID FROM Ｔ＿図書").Rows)
+    End Sub
+
+    <Fact>
+    Public Sub A_new_row_with_no_detail_column_mapped_still_gets_its_detail_record()
+        User.Run(Sub(u)
+                     Dim f = Started(u, Three)
+                     f.btn_Next.PerformClick()
+                     Dim header = f.DG_Zousyo.GetCellBounds(0, 1)
+                     User.Raise(f.DG_Zousyo, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, header.Left + 5, header.Top - 5, 0))
+                     f.cmb_Koumoku.SelectedItem = "登録番号"
+                     User.Raise(f.cmb_Koumoku, "OnSelectionChangeCommitted", EventArgs.Empty)
+                     f.btn_Next.PerformClick()
+                     u.Answers(User.Ok)
+                     f.btn_Next.PerformClick()
+                     Assert.Equal({"取り込みが終了しました。"}, u.Messages)
+                 End Sub)
+        Assert.Equal({1L, 2L, 3L}, Db.Query("SELECT ID FROM Ｔ＿図書詳細 ORDER BY ID").Rows.Cast(Of DataRow).Select(Function(r) r("ID")))
     End Sub
 
     <Fact>
