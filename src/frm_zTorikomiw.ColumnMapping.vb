@@ -9,7 +9,7 @@ Partial Public Class frm_zTorikomiw
     ''' Shows the field combo over the column that was pressed and preselects that column's current
     ''' field.
     ''' </summary>
-    Private Sub DG_Meibo_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) _
+    Private Sub DG_Zousyo_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) _
                Handles DG_Zousyo.MouseDown
         Dim pnt As Point
         Dim hti As DataGrid.HitTestInfo
@@ -53,7 +53,7 @@ Partial Public Class frm_zTorikomiw
         End If
     End Sub
 
-    Private Sub DG_Meibo_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub DG_Zousyo_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) _
         Handles DG_Zousyo.Scroll
         ' The combo's position was taken from the column's bounds before scrolling and no longer
         ' matches, so it is hidden until the next mouse press or move.
@@ -64,7 +64,7 @@ Partial Public Class frm_zTorikomiw
     ''' Shows the field combo over a column header or column border while the pointer is over it,
     ''' and hides it when the pointer is off the grid's contents.
     ''' </summary>
-    Private Sub DG_Meibo_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) _
+    Private Sub DG_Zousyo_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) _
         Handles DG_Zousyo.MouseMove
 
         Dim pnt As Point

@@ -10,7 +10,7 @@ Partial Public Class frm_zTorikomiw
     ''' flags, 請求番号 and 選択, which are always written. rb_Up and rb_NoUp decide whether existing
     ''' records are overwritten.
     ''' </summary>
-    Private Sub Insrt_Zousyo()
+    Private Sub Insert_Zousyo()
         Dim i As Integer = 0
         '登録
         Dim ins_SQL1 As String

@@ -569,7 +569,7 @@ Partial Public Class frm_zTorikomiw
         btn_Next.Text = "実行"
         ' The check runs before the insert.
         Torikomi_Check()
-        Insrt_Zousyo()
+        Insert_Zousyo()
         If MessageBox.Show("取り込みが終了しました。", "取込み終了", _
                                   MessageBoxButtons.OK, MessageBoxIcon.Information) = DialogResult.OK Then
             '----------------------------------------------------------

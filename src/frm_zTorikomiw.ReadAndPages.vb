@@ -795,7 +795,7 @@ Partial Public Class frm_zTorikomiw
                 '３面目の時の次へボタンクリック
                 '実行処理
 
-                Call Insrt_Zousyo()
+                Call Insert_Zousyo()
 
                 If MessageBox.Show("取り込みが終了しました。", "取込み終了", _
                             MessageBoxButtons.OK, _
@@ -841,7 +841,7 @@ Partial Public Class frm_zTorikomiw
 #End Region
 
     'データグリッドの設定
-    Private Function CreateDG_Meibo() As Long
+    Private Function CreateDG_Zousyo() As Long
 
         Dim Tani As Double
         'Width値を巻数で割っておく幅

@@ -316,13 +316,14 @@ Partial Public Class frm_zTorikomiw
     End Sub
 
     ''' <summary>
-    ''' Err is True when the server connection succeeds and False when it fails. Only on success is
-    ''' the wizard built by zCreate. The path button is enabled only when the connection fails.
+    ''' Connected is True when the server connection succeeds and False when it fails. Only on
+    ''' success is the wizard built by zCreate. The path button is enabled only when the connection
+    ''' fails.
     ''' </summary>
-    Private Sub frm_sTorikomiw_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frm_zTorikomiw_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim cn As New SqlConnection
-        Dim Err As Boolean
-        Err = True
+        Dim Connected As Boolean
+        Connected = True
         lbl_Path.Text = ""
 
         Try
@@ -334,7 +335,7 @@ Partial Public Class frm_zTorikomiw
 
         Catch exp As Exception
             MessageBox.Show("スクールプロデータベースに接続出来ません", "ｴﾗｰ", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Err = False
+            Connected = False
         Finally
 
             ' If Open threw, the state is still Closed, so Close runs only on a connection that
@@ -342,7 +343,7 @@ Partial Public Class frm_zTorikomiw
             If Not cn.State = ConnectionState.Closed Then
                 cn.Close()
             End If
-            If Err = True Then
+            If Connected = True Then
                 zCreate()
                 but_Path.Enabled = False
             Else
@@ -383,7 +384,7 @@ Partial Public Class frm_zTorikomiw
         CreateNo()
         frmNo = 1
         ' The wizard starts on page 1, so only Panel1 is shown and Back is disabled.
-        CreateDG_Meibo()
+        CreateDG_Zousyo()
 
         btn_Back.Enabled = False
         Panel1.Visible = True
