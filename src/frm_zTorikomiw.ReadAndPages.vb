@@ -21,38 +21,32 @@ Partial Public Class frm_zTorikomiw
     Private Sub doWork()
         Dim kb As Int32
         Dim Record() As Object
-        Dim mj As Int32
-        Dim i, cntTorikomi, cntSyori As Int32
+        Dim i As Int32
         Dim sw As System.IO.StreamReader
         Dim cnt As Int32
         Dim aryT() As String
-        Dim Shousai As String
+        Dim AuthorKana As String
         Dim Aryr() As String
-        Dim Riyoukyoku() As String
-        Dim ZairyouLine As String
-        Dim RiyoukyokuFlg As Boolean
-        Dim Saishu_H As String
+        Dim NoteFlg As Boolean
         Dim j As Int32
 
-        Dim Bunrui As String
-        Dim TaitoH As String
+        Dim TagText As String
+        Dim Subfields As String
         Dim Bangou As String
         Dim Bunruikigou As String
-        Dim Ref_Koumoku As String            '項目参照
-        Dim Dainitaitou As String            '第二タイトル
+        Dim Price As String            '本体価格
+        Dim Volume As String            '巻冊記号
         Dim Ttl_Hoka As String               'タイトル関連情報
         Dim Chosya As String
 
-        Dim Keman As String, hj As String
-        Dim CNN As String, yb As String, kz As String
-        Dim ii As String, hh As String, ue7 As String, s7ue As String, Chk_Material As Boolean
-        Dim Bk4 As String, Bk5 As String, bn6 As String
+        Dim Contents As String, Series As String
+        Dim Publisher As String, PubYear As String
+        Dim Pages As String, BookSize As String, SeriesKana As String, TitleKana As String, Chk_Material As Boolean
+        Dim SubTitle As String, SubTitleKana As String, NoteAuthor As String
 
-        Dim wRiyoukyoku As String
+        Dim wNote As String
 
-        Dim wCNT As Long
-        Dim wZousyo As String
-        Dim yyy As Int32
+        Dim wVolume As String
 
         Dim dr As DataRow                  'データロー
         Dim js As Int32
@@ -63,8 +57,6 @@ Partial Public Class frm_zTorikomiw
 
         '-----------------	
         kb = 0
-        cntTorikomi = 0
-        cntSyori = 0
         j = 1
         ReDim Record(70)
         cnt = 0
@@ -82,47 +74,39 @@ Partial Public Class frm_zTorikomiw
             cnt = 0
 
             Bangou = ""
-            Ref_Koumoku = ""
+            Price = ""
             Bunruikigou = ""
             Ttl_Hoka = ""
             Chosya = ""
-            CNN = ""
-            yb = ""
-            kz = ""
-            ii = ""
-            hh = ""
-            hj = ""
-            s7ue = ""
-            ue7 = ""
-            Shousai = ""
-            Keman = ""
-            Dainitaitou = ""
-            wZousyo = ""
-            Bk4 = ""
-            Bk5 = ""
+            Publisher = ""
+            PubYear = ""
+            Pages = ""
+            BookSize = ""
+            Series = ""
+            TitleKana = ""
+            SeriesKana = ""
+            AuthorKana = ""
+            Contents = ""
+            Volume = ""
+            wVolume = ""
+            SubTitle = ""
+            SubTitleKana = ""
             dataMemo = ""
-            bn6 = ""
+            NoteAuthor = ""
 
-            num = 0
             ' Numbering starts one above the largest existing registration number.
-            wCNT = MAX_TourokuNo()
-            num = wCNT + 1
-            ZairyouLine = ""
+            num = MAX_TourokuNo() + 1
             Chk_Material = False
-            Riyoukyoku = Nothing
-            yyy = 0
-            Saishu_H = ""
-            RiyoukyokuFlg = False
-            wRiyoukyoku = ""
+            NoteFlg = False
+            wNote = ""
 
             wRecCNT = 0
 
             Do Until sw.EndOfStream
                 line = sw.ReadLine
-                Bunrui = ""
-                TaitoH = ""
+                TagText = ""
+                Subfields = ""
                 i = 0
-                ZairyouLine = ""
 
 
                 If Len(line) > 0 Then
@@ -130,10 +114,10 @@ Partial Public Class frm_zTorikomiw
                     ' non-empty line shorter than 5 characters throws here, and a tagged line
                     ' shorter than 26 throws at Substring(26). Either one ends the whole import
                     ' through the Catch.
-                    Bunrui = line.Substring(5)
-                    If Bunrui.StartsWith("020 ") Then
-                        TaitoH = line.Substring(26)
-                        Aryr = TaitoH.Split("|")
+                    TagText = line.Substring(5)
+                    If TagText.StartsWith("020 ") Then
+                        Subfields = line.Substring(26)
+                        Aryr = Subfields.Split("|")
                         i = Aryr.Length
                         For j = 0 To i - 1
                             tmp = ""
@@ -150,16 +134,16 @@ Partial Public Class frm_zTorikomiw
                                         Bangou = Regex.Replace(Bangou, "[^0-9]", "")
                                     End If
                                     If tmp.StartsWith("c ") Then
-                                        Ref_Koumoku = tmp.Substring(2)
-                                        Ref_Koumoku = Regex.Replace(Ref_Koumoku, "[^0-9]", "")
+                                        Price = tmp.Substring(2)
+                                        Price = Regex.Replace(Price, "[^0-9]", "")
                                     End If
                                 End If
                             End If
                         Next
                     End If
-                    If Bunrui.StartsWith("084 ") Then
-                        TaitoH = line.Substring(26)
-                        Aryr = TaitoH.Split("|")
+                    If TagText.StartsWith("084 ") Then
+                        Subfields = line.Substring(26)
+                        Aryr = Subfields.Split("|")
                         i = Aryr.Length
                         For j = 0 To i - 1
                             tmp = ""
@@ -176,9 +160,9 @@ Partial Public Class frm_zTorikomiw
                         Next
                     End If
 
-                    If Bunrui.StartsWith("24500 ") Then         'タイトル
-                        TaitoH = line.Substring(26)
-                        aryT = TaitoH.Split("|")
+                    If TagText.StartsWith("24500 ") Then         'タイトル
+                        Subfields = line.Substring(26)
+                        aryT = Subfields.Split("|")
                         i = aryT.Length
                         For j = 0 To i - 1
                             tmp = ""
@@ -212,128 +196,119 @@ Partial Public Class frm_zTorikomiw
                                     Chosya = Chosya.Replace(",", "")
                                 End If
                                 If tmp.StartsWith("n ") Then
-                                    Dainitaitou = Trim(tmp.Substring(2))
-                                    Dainitaitou = Dainitaitou.Replace(":", "")
-                                    Dainitaitou = Dainitaitou.Replace(";", "")
-                                    Dainitaitou = Dainitaitou.Replace("/", "")
-                                    Dainitaitou = Dainitaitou.Replace(".", "")
-                                    Dainitaitou = Dainitaitou.Replace("'", "")
-                                    Dainitaitou = Dainitaitou.Replace(",", "")
+                                    Volume = Trim(tmp.Substring(2))
+                                    Volume = Volume.Replace(":", "")
+                                    Volume = Volume.Replace(";", "")
+                                    Volume = Volume.Replace("/", "")
+                                    Volume = Volume.Replace(".", "")
+                                    Volume = Volume.Replace("'", "")
+                                    Volume = Volume.Replace(",", "")
                                     ' The cleaned text is added to the title first, and only then
                                     ' cut down to digits for the volume column. For example "第3巻"
                                     ' adds "第3巻" to the title and leaves "3".
-                                    Ttl_Hoka = Ttl_Hoka & Dainitaitou
-                                    Dainitaitou = Regex.Replace(Dainitaitou, "[^0-9]", "")
+                                    Ttl_Hoka = Ttl_Hoka & Volume
+                                    Volume = Regex.Replace(Volume, "[^0-9]", "")
                                 End If
                             End If
                         Next
                     End If
-                    If Bunrui.StartsWith("260 ") Then
-                        TaitoH = line.Substring(26)
-                        aryT = TaitoH.Split("|")
+                    If TagText.StartsWith("260 ") Then
+                        Subfields = line.Substring(26)
+                        aryT = Subfields.Split("|")
                         i = aryT.Length
                         For j = 0 To i - 1
                             tmp = ""
                             tmp = aryT(j)
                             If tmp <> "" Then
-                                If tmp.StartsWith("a ") Then
-                                    CNN = Trim(tmp.Substring(2))
-                                    CNN = CNN.Replace(":", "")
-                                    CNN = CNN.Replace(";", "")
-                                    CNN = CNN.Replace("/", "")
-                                    CNN = CNN.Replace(".", "")
-                                    CNN = CNN.Replace("'", "")
-                                    CNN = CNN.Replace(",", "")
-                                End If
                                 If tmp.StartsWith("b ") Then
-                                    yb = Trim(tmp.Substring(2))
-                                    yb = yb.Replace(":", "")
-                                    yb = yb.Replace(";", "")
-                                    yb = yb.Replace("/", "")
-                                    yb = yb.Replace(".", "")
-                                    yb = yb.Replace("'", "")
-                                    yb = yb.Replace(",", "")
+                                    Publisher = Trim(tmp.Substring(2))
+                                    Publisher = Publisher.Replace(":", "")
+                                    Publisher = Publisher.Replace(";", "")
+                                    Publisher = Publisher.Replace("/", "")
+                                    Publisher = Publisher.Replace(".", "")
+                                    Publisher = Publisher.Replace("'", "")
+                                    Publisher = Publisher.Replace(",", "")
 
                                 End If
                                 If tmp.StartsWith("c ") Then
-                                    kz = Trim(tmp.Substring(2))
-                                    kz = Regex.Replace(kz, "[^0-9]", "")
+                                    PubYear = Trim(tmp.Substring(2))
+                                    PubYear = Regex.Replace(PubYear, "[^0-9]", "")
                                     ' The year keeps only the first four digits, e.g. "2015.3"
                                     ' becomes "20153" and then "2015".
-                                    kz = Mid(kz, 1, 4)
-                                    kz = StrConv(kz, VbStrConv.Narrow)
+                                    PubYear = Mid(PubYear, 1, 4)
+                                    PubYear = StrConv(PubYear, VbStrConv.Narrow)
                                 End If
                             End If
                         Next
                     End If
-                    If Bunrui.StartsWith("300 ") Then
-                        TaitoH = line.Substring(26)
-                        aryT = TaitoH.Split("|")
+                    If TagText.StartsWith("300 ") Then
+                        Subfields = line.Substring(26)
+                        aryT = Subfields.Split("|")
                         i = aryT.Length
                         For j = 0 To i - 1
                             tmp = ""
                             tmp = aryT(j)
                             If tmp <> "" Then
                                 If tmp.StartsWith("a ") Then
-                                    ii = Trim(tmp.Substring(2))
-                                    ii = ii.Replace(":", "")
-                                    ii = ii.Replace(";", "")
-                                    ii = ii.Replace("/", "")
-                                    ii = ii.Replace(".", "")
-                                    ii = ii.Replace("'", "")
-                                    ii = ii.Replace(",", "")
+                                    Pages = Trim(tmp.Substring(2))
+                                    Pages = Pages.Replace(":", "")
+                                    Pages = Pages.Replace(";", "")
+                                    Pages = Pages.Replace("/", "")
+                                    Pages = Pages.Replace(".", "")
+                                    Pages = Pages.Replace("'", "")
+                                    Pages = Pages.Replace(",", "")
                                     ' Unlike the other fields, these two also drop "+".
-                                    ii = ii.Replace("+", "")
+                                    Pages = Pages.Replace("+", "")
                                 End If
                                 If tmp.StartsWith("c ") Then
-                                    hh = Trim(tmp.Substring(2))
-                                    hh = hh.Replace(":", "")
-                                    hh = hh.Replace(";", "")
-                                    hh = hh.Replace("/", "")
-                                    hh = hh.Replace(".", "")
-                                    hh = hh.Replace("'", "")
-                                    hh = hh.Replace(",", "")
-                                    hh = hh.Replace("+", "")
+                                    BookSize = Trim(tmp.Substring(2))
+                                    BookSize = BookSize.Replace(":", "")
+                                    BookSize = BookSize.Replace(";", "")
+                                    BookSize = BookSize.Replace("/", "")
+                                    BookSize = BookSize.Replace(".", "")
+                                    BookSize = BookSize.Replace("'", "")
+                                    BookSize = BookSize.Replace(",", "")
+                                    BookSize = BookSize.Replace("+", "")
                                 End If
                             End If
                         Next
                     End If
-                    If Bunrui.StartsWith("4900 ") Then         '巻号注記
-                        TaitoH = line.Substring(26)
-                        aryT = TaitoH.Split("|")
+                    If TagText.StartsWith("4900 ") Then         '巻号注記
+                        Subfields = line.Substring(26)
+                        aryT = Subfields.Split("|")
                         i = aryT.Length
                         For j = 0 To i - 1
                             tmp = ""
                             tmp = aryT(j)
                             If tmp <> "" Then
                                 If tmp.StartsWith("a ") Then
-                                    hj = hj & Trim(tmp.Substring(2))
-                                    hj = hj.Replace(":", "")
-                                    hj = hj.Replace(";", "")
-                                    hj = hj.Replace("/", "")
-                                    hj = hj.Replace(".", "")
-                                    hj = hj.Replace("'", "")
-                                    hj = hj.Replace(",", "")
+                                    Series = Series & Trim(tmp.Substring(2))
+                                    Series = Series.Replace(":", "")
+                                    Series = Series.Replace(";", "")
+                                    Series = Series.Replace("/", "")
+                                    Series = Series.Replace(".", "")
+                                    Series = Series.Replace("'", "")
+                                    Series = Series.Replace(",", "")
                                 End If
                                 If tmp.StartsWith("v ") Then
                                     ' This overwrites any volume number taken from a title "n "
                                     ' subfield, and it is also appended to hj.
-                                    Dainitaitou = Trim(tmp.Substring(2))
-                                    Dainitaitou = Dainitaitou.Replace(":", "")
-                                    Dainitaitou = Dainitaitou.Replace(";", "")
-                                    Dainitaitou = Dainitaitou.Replace("/", "")
-                                    Dainitaitou = Dainitaitou.Replace(".", "")
-                                    Dainitaitou = Dainitaitou.Replace("'", "")
-                                    Dainitaitou = Dainitaitou.Replace(",", "")
-                                    hj = hj & Dainitaitou
-                                    Dainitaitou = Regex.Replace(Dainitaitou, "[^0-9]", "")
+                                    Volume = Trim(tmp.Substring(2))
+                                    Volume = Volume.Replace(":", "")
+                                    Volume = Volume.Replace(";", "")
+                                    Volume = Volume.Replace("/", "")
+                                    Volume = Volume.Replace(".", "")
+                                    Volume = Volume.Replace("'", "")
+                                    Volume = Volume.Replace(",", "")
+                                    Series = Series & Volume
+                                    Volume = Regex.Replace(Volume, "[^0-9]", "")
                                 End If
                             End If
                         Next
                     End If
-                    If Bunrui.StartsWith("88000 ") Then         'シリーズ
-                        TaitoH = line.Substring(26)
-                        aryT = TaitoH.Split("|")
+                    If TagText.StartsWith("88000 ") Then         'シリーズ
+                        Subfields = line.Substring(26)
+                        aryT = Subfields.Split("|")
                         i = aryT.Length
                         For j = 0 To i - 1
                             tmp = ""
@@ -348,21 +323,21 @@ Partial Public Class frm_zTorikomiw
                                     End If
                                 End If
                                 If tmp.StartsWith("a ") Then         'シリーズ名
-                                    s7ue = s7ue & Trim(tmp.Substring(2))
+                                    TitleKana = TitleKana & Trim(tmp.Substring(2))
                                 End If
                                 If tmp.StartsWith("b ") Then         'シリーズ名
-                                    s7ue = s7ue & Trim(tmp.Substring(2))
+                                    TitleKana = TitleKana & Trim(tmp.Substring(2))
                                 End If
                                 ' Only katakana ア–ン, "ー", ASCII digits, letters and spaces
                                 ' survive, e.g. "ABCシリーズ; 5" becomes "ABCシリーズ 5".
-                                s7ue = Regex.Replace(s7ue, "[^ア-ンー0-9A-Za-z ]", "")
+                                TitleKana = Regex.Replace(TitleKana, "[^ア-ンー0-9A-Za-z ]", "")
                             End If
                         Next
                     End If
 
-                    If Bunrui.StartsWith("8800 ") Then         'シリーズ
-                        TaitoH = line.Substring(26)
-                        aryT = TaitoH.Split("|")
+                    If TagText.StartsWith("8800 ") Then         'シリーズ
+                        Subfields = line.Substring(26)
+                        aryT = Subfields.Split("|")
                         i = aryT.Length
                         For j = 0 To i - 1
                             tmp = ""
@@ -374,26 +349,26 @@ Partial Public Class frm_zTorikomiw
                                     End If
                                 End If
                                 If tmp.StartsWith("a ") Then         'シリーズ名
-                                    ue7 = ue7 & Trim(tmp.Substring(2))
-                                    ue7 = Regex.Replace(ue7, "[^ア-ンー0-9A-Za-z ]", "")
+                                    SeriesKana = SeriesKana & Trim(tmp.Substring(2))
+                                    SeriesKana = Regex.Replace(SeriesKana, "[^ア-ンー0-9A-Za-z ]", "")
                                 End If
                                 If tmp.StartsWith("v ") Then
-                                    wZousyo = Trim(tmp.Substring(2))
-                                    wZousyo = wZousyo.Replace(":", "")
-                                    wZousyo = wZousyo.Replace(";", "")
-                                    wZousyo = wZousyo.Replace("/", "")
-                                    wZousyo = wZousyo.Replace(".", "")
-                                    wZousyo = wZousyo.Replace("'", "")
-                                    wZousyo = wZousyo.Replace(",", "")
-                                    ue7 = ue7 & wZousyo
+                                    wVolume = Trim(tmp.Substring(2))
+                                    wVolume = wVolume.Replace(":", "")
+                                    wVolume = wVolume.Replace(";", "")
+                                    wVolume = wVolume.Replace("/", "")
+                                    wVolume = wVolume.Replace(".", "")
+                                    wVolume = wVolume.Replace("'", "")
+                                    wVolume = wVolume.Replace(",", "")
+                                    SeriesKana = SeriesKana & wVolume
                                 End If
                             End If
                         Next
                     End If
 
-                    If Bunrui.StartsWith("AK700 ") Or Bunrui.StartsWith("AK710 ") Then
-                        TaitoH = line.Substring(26)
-                        Aryr = TaitoH.Split("|")
+                    If TagText.StartsWith("AK700 ") Or TagText.StartsWith("AK710 ") Then
+                        Subfields = line.Substring(26)
+                        Aryr = Subfields.Split("|")
                         i = Aryr.Length
                         For j = 0 To i - 1
                             tmp = ""
@@ -406,9 +381,9 @@ Partial Public Class frm_zTorikomiw
                                     ' items are joined by a single space with no leading space. It
                                     ' is reset when the record ends.
                                     If Chk_Material Then
-                                        Shousai = Shousai & " " & tmp
+                                        AuthorKana = AuthorKana & " " & tmp
                                     Else
-                                        Shousai = Shousai & tmp
+                                        AuthorKana = AuthorKana & tmp
                                         Chk_Material = True
                                     End If
                                 End If
@@ -419,84 +394,84 @@ Partial Public Class frm_zTorikomiw
                     ' This note may run over several lines. Text is gathered here and split into
                     ' subfields only when the next line that is not a continuation arrives. A
                     ' 50500 line that is the last line of the file is never split.
-                    If Bunrui.StartsWith("50500 ") Then
-                        RiyoukyokuFlg = True
-                        wRiyoukyoku = wRiyoukyoku & line.Substring(26)
+                    If TagText.StartsWith("50500 ") Then
+                        NoteFlg = True
+                        wNote = wNote & line.Substring(26)
 
                     Else
-                        If RiyoukyokuFlg Then
+                        If NoteFlg Then
                             ' A continuation line has ten blanks where the tag would be. It is
                             ' joined with one space unless it already starts with a space, so a
                             ' word broken across lines keeps a single gap.
-                            If Bunrui.StartsWith("          ") Then
+                            If TagText.StartsWith("          ") Then
                                 If Not line.Substring(26).StartsWith(" ") Then
-                                    wRiyoukyoku = wRiyoukyoku & " " & line.Substring(26)
+                                    wNote = wNote & " " & line.Substring(26)
                                 Else
-                                    wRiyoukyoku = wRiyoukyoku & line.Substring(26)
+                                    wNote = wNote & line.Substring(26)
                                 End If
                             Else
                                 ' This runs before the "SYS " check below on the same line, so
-                                ' Keman and bn6 are already filled when a record ends right after
-                                ' the note.
-                                aryT = wRiyoukyoku.Split("|")
+                                ' Contents and NoteAuthor are already filled when a record ends
+                                ' right after the note.
+                                aryT = wNote.Split("|")
                                 i = aryT.Length
                                 For j = 0 To i - 1
                                     tmp = ""
                                     tmp = aryT(j)
                                     If tmp <> "" Then
                                         If tmp.StartsWith("t ") Then
-                                            Keman = Keman & " " & tmp.Substring(2)
-                                            Keman = Keman.Replace(":", "")
-                                            Keman = Keman.Replace(";", "")
-                                            Keman = Keman.Replace("/", "")
-                                            Keman = Keman.Replace(".", "")
-                                            Keman = Keman.Replace("'", "")
-                                            Keman = Keman.Replace(",", "")
+                                            Contents = Contents & " " & tmp.Substring(2)
+                                            Contents = Contents.Replace(":", "")
+                                            Contents = Contents.Replace(";", "")
+                                            Contents = Contents.Replace("/", "")
+                                            Contents = Contents.Replace(".", "")
+                                            Contents = Contents.Replace("'", "")
+                                            Contents = Contents.Replace(",", "")
                                         End If
                                         If tmp.StartsWith("r ") Then
-                                            bn6 = bn6 & tmp.Substring(2)
-                                            bn6 = bn6.Replace(":", "")
-                                            bn6 = bn6.Replace(";", "")
-                                            bn6 = bn6.Replace("/", "")
-                                            bn6 = bn6.Replace(".", "")
-                                            bn6 = bn6.Replace("'", "")
-                                            bn6 = bn6.Replace(",", "")
+                                            NoteAuthor = NoteAuthor & tmp.Substring(2)
+                                            NoteAuthor = NoteAuthor.Replace(":", "")
+                                            NoteAuthor = NoteAuthor.Replace(";", "")
+                                            NoteAuthor = NoteAuthor.Replace("/", "")
+                                            NoteAuthor = NoteAuthor.Replace(".", "")
+                                            NoteAuthor = NoteAuthor.Replace("'", "")
+                                            NoteAuthor = NoteAuthor.Replace(",", "")
 
                                         End If
                                     End If
                                 Next
-                                RiyoukyokuFlg = False
-                                wRiyoukyoku = ""
+                                NoteFlg = False
+                                wNote = ""
                             End If
                         End If
 
                     End If
 
-                    If Bunrui.StartsWith("7400 ") Then
-                        TaitoH = line.Substring(26)
-                        aryT = TaitoH.Split("|")
+                    If TagText.StartsWith("7400 ") Then
+                        Subfields = line.Substring(26)
+                        aryT = Subfields.Split("|")
                         i = aryT.Length
                         For j = 0 To i - 1
                             tmp = ""
                             tmp = aryT(j)
                             If tmp <> "" Then
                                 If tmp.StartsWith("a ") Then
-                                    Bk4 = Bk4 & Trim(tmp.Substring(2))
-                                    Bk4 = Bk4.Replace(":", "")
-                                    Bk4 = Bk4.Replace(";", "")
-                                    Bk4 = Bk4.Replace("/", "")
-                                    Bk4 = Bk4.Replace(".", "")
-                                    Bk4 = Bk4.Replace("'", "")
-                                    Bk4 = Bk4.Replace(",", "")
+                                    SubTitle = SubTitle & Trim(tmp.Substring(2))
+                                    SubTitle = SubTitle.Replace(":", "")
+                                    SubTitle = SubTitle.Replace(";", "")
+                                    SubTitle = SubTitle.Replace("/", "")
+                                    SubTitle = SubTitle.Replace(".", "")
+                                    SubTitle = SubTitle.Replace("'", "")
+                                    SubTitle = SubTitle.Replace(",", "")
 
                                 End If
                             End If
                         Next
                     End If
 
-                    If Bunrui.StartsWith("500 ") Then
-                        TaitoH = line.Substring(26)
-                        aryT = TaitoH.Split("|")
+                    If TagText.StartsWith("500 ") Then
+                        Subfields = line.Substring(26)
+                        aryT = Subfields.Split("|")
                         i = aryT.Length
                         For j = 0 To i - 1
                             tmp = ""
@@ -518,24 +493,23 @@ Partial Public Class frm_zTorikomiw
 
                     '--------------------------------------
 
-                    If Bunrui.StartsWith("SYS ") Then
+                    If TagText.StartsWith("SYS ") Then
                         wRecCNT = wRecCNT + 1
 
                         ' With no volume note but with both an 8800 series and a 7400 entry, the
-                        ' 8800 series moves to the Bk5 column and its own column is left empty.
-                        If hj = "" And ue7 <> "" Then          'シリーズ名
-                            If Bk4 <> "" Then
-                                Bk5 = ue7
-                                ue7 = ""
+                        ' 8800 series moves to the SubTitleKana column and its own column is left
+                        ' empty.
+                        If Series = "" And SeriesKana <> "" Then          'シリーズ名
+                            If SubTitle <> "" Then
+                                SubTitleKana = SeriesKana
+                                SeriesKana = ""
                             End If
                         End If
                         ' With no author from the title line but with material items present, the
                         ' author comes from the "r " subfields of the 50500 note.
-                        If Chosya = "" And Shousai <> "" Then
-                            Chosya = bn6
+                        If Chosya = "" And AuthorKana <> "" Then
+                            Chosya = NoteAuthor
                         End If
-                        Riyoukyoku = Nothing
-                        yyy = 0
                         Chk_Material = False
 
                         Record(0) = LeftB(Bangou, 13)
@@ -545,29 +519,29 @@ Partial Public Class frm_zTorikomiw
                         num = num + 1
                         Record(2) = Format(Now(), "yyyy/MM/dd")
                         Record(3) = LeftB(Ttl_Hoka, 255)
-                        Record(4) = LeftB(ZenHanHenkan(s7ue), 255)
-                        Record(5) = LeftB(Bk4, 255)
-                        Record(6) = LeftB(ZenHanHenkan(Bk5), 255)
+                        Record(4) = LeftB(ZenHanHenkan(TitleKana), 255)
+                        Record(5) = LeftB(SubTitle, 255)
+                        Record(6) = LeftB(ZenHanHenkan(SubTitleKana), 255)
 
-                        Record(7) = LeftB(hj, 255)
-                        Record(8) = LeftB(ZenHanHenkan(ue7), 255)
+                        Record(7) = LeftB(Series, 255)
+                        Record(8) = LeftB(ZenHanHenkan(SeriesKana), 255)
                         Record(9) = LeftB(Chosya, 255)
-                        Record(10) = LeftB(ZenHanHenkan(Shousai), 255)
+                        Record(10) = LeftB(ZenHanHenkan(AuthorKana), 255)
                         Record(11) = ""
                         Record(12) = LeftB(ZenHanHenkan(Bunruikigou), 10)
                         Record(13) = ""
-                        Record(14) = LeftB(ZenHanHenkan(Dainitaitou), 10)
-                        Record(15) = LeftB(yb, 80)
-                        Record(16) = LeftB(kz, 4)
-                        Record(17) = LeftB(ii, 50)
-                        Record(18) = LeftB(hh, 50)
-                        If Ref_Koumoku = "" Then
+                        Record(14) = LeftB(ZenHanHenkan(Volume), 10)
+                        Record(15) = LeftB(Publisher, 80)
+                        Record(16) = LeftB(PubYear, 4)
+                        Record(17) = LeftB(Pages, 50)
+                        Record(18) = LeftB(BookSize, 50)
+                        If Price = "" Then
                             Record(19) = ""
                         Else
-                            Record(19) = CInt(LeftB(Ref_Koumoku, 7))
+                            Record(19) = CInt(LeftB(Price, 7))
                         End If
                         Record(20) = ""
-                        Record(21) = LeftB(Keman, 1000)
+                        Record(21) = LeftB(Contents, 1000)
                         Record(22) = ""
                         Record(23) = ""
                         Record(24) = ""
@@ -604,26 +578,25 @@ Partial Public Class frm_zTorikomiw
                         tblDaityou.AcceptChanges()
 
                         Bangou = ""
-                        Ref_Koumoku = ""
+                        Price = ""
                         Bunruikigou = ""
                         Ttl_Hoka = ""
                         Chosya = ""
-                        CNN = ""
-                        yb = ""
-                        kz = ""
-                        ii = ""
-                        hh = ""
-                        hj = ""
-                        s7ue = ""
-                        ue7 = ""
-                        Shousai = ""
-                        Keman = ""
-                        Dainitaitou = ""
-                        wZousyo = ""
-                        Bk4 = ""
-                        Bk5 = ""
+                        Publisher = ""
+                        PubYear = ""
+                        Pages = ""
+                        BookSize = ""
+                        Series = ""
+                        TitleKana = ""
+                        SeriesKana = ""
+                        AuthorKana = ""
+                        Contents = ""
+                        Volume = ""
+                        wVolume = ""
+                        SubTitle = ""
+                        SubTitleKana = ""
                         dataMemo = ""
-                        bn6 = ""
+                        NoteAuthor = ""
 
                         ' Only slots 0 to 42 are reset. These are the only slots the code fills.
                         For j = 0 To 42
@@ -632,7 +605,6 @@ Partial Public Class frm_zTorikomiw
                     End If
                 End If
 
-                mj = 0
                 cnt = cnt + cCount
                 waitDlg.PerformStep()
 
