@@ -36,13 +36,11 @@ Partial Public Class frm_zTorikomiw
         Dim sqlcn As New SqlClient.SqlConnection
         Dim sqlql As New SqlClient.SqlCommand
         Dim Toroku_No As String = ""
-        Dim w_ISBN As String = ""
-        Dim BBBTSBN As String = ""
         ' Max_ID is read once from M_ID() before the loop. After that it only advances in memory,
-        ' at 796 and in the row Catch.
+        ' after each row of the new-record branch and in the row Catch.
         Dim Max_ID As Integer = 0
         Dim w_Id As Integer = 0
-        Dim flg_Chk As String = ""
+        Dim Seikyu_No As String = ""
         Dim WK_SYUBETU() As String
         Dim i_CD As String
         Dim i_mei As String
@@ -51,12 +49,12 @@ Partial Public Class frm_zTorikomiw
         Max_ID = M_ID()
         ''((( 2016/11/17 追加  END  )))
         Try
-            ' One connection serves every statement for all rows. It is closed at 813.
+            ' One connection serves every statement for all rows. It is closed after the loop.
             sqlcn.ConnectionString = Connection
             sqlql.Connection = sqlcn
             sqlcn.Open()
 
-            ' 814 restores the cursor on every path out of both Try blocks.
+            ' The cursor is restored at the end on every path out of both Try blocks.
             Me.Cursor = Cursors.WaitCursor
 
             For i = 0 To tblDaityou.Rows.Count - 1
@@ -81,8 +79,8 @@ Partial Public Class frm_zTorikomiw
                     If col_ISBN >= 0 Then
                         If tblDaityou.Rows(i)(col_ISBN) <> "" Then
                             '(((( 2017/06/23 START ))))
-                            i_CD = CStr(tblDaityou.Rows(i)(col_ISBN)).ToString
-                            i_mei = CStr(tblDaityou.Rows(i)(col_ISBN)).ToString
+                            i_CD = CStr(tblDaityou.Rows(i)(col_ISBN))
+                            i_mei = CStr(tblDaityou.Rows(i)(col_ISBN))
 
                             ' Hyphens are removed here only for the length test. i_mei keeps the
                             ' original text for the branches below.
@@ -99,25 +97,21 @@ Partial Public Class frm_zTorikomiw
                                 i_mei = i_mei.Replace("-", "")
                                 i_CD = Microsoft.VisualBasic.Left(i_CD, (Microsoft.VisualBasic.Len(i_CD) - 1))
                                 i_CD = "978" & i_mei & checkDe("978" & i_CD)
-                                Dim work_isbn As String = i_CD
-                                ' Formatting here and removing the hyphens at 102 sends the value
+                                ' Formatting here and removing the hyphens below sends the value
                                 ' through CDbl. A non-numeric string throws at this point, and the
                                 ' row is reported by the Catch.
-                                i_CD = Format(CDbl(work_isbn), "###-#-######-##-#")
+                                i_CD = Format(CDbl(i_CD), "###-#-######-##-#")
 
                             ElseIf Len(i_CD) = 9 Then
                                 i_mei = i_mei.Replace("-", "")
                                 i_CD = "978" & i_mei & checkDe("978" & i_CD)
-                                Dim work_isbn As String = i_CD
-                                i_CD = Format(CDbl(work_isbn), "###-#-######-##-#")
+                                i_CD = Format(CDbl(i_CD), "###-#-######-##-#")
 
                             ElseIf Len(i_CD) = 12 Then
-                                Dim work_isbn As String = i_CD
-                                i_CD = Format(CDbl(work_isbn), "###-#-######-##-#")
+                                i_CD = Format(CDbl(i_CD), "###-#-######-##-#")
 
                             ElseIf Len(i_CD) = 13 Then
-                                Dim work_isbn As String = i_CD
-                                i_CD = Format(CDbl(work_isbn), "###-#-######-##-#")
+                                i_CD = Format(CDbl(i_CD), "###-#-######-##-#")
                             End If
 
                             ' Values of any other length skip every step above and are stored as
@@ -129,7 +123,6 @@ Partial Public Class frm_zTorikomiw
                             ins_SQL2 = ins_SQL2 + "ISBN" + ","
                             wk_SQL2 = wk_SQL2 + SqlParam(sqlql, i_CD) + ","
                             upd_SQL = upd_SQL + "ISBN=" + SqlParam(sqlql, i_CD) + ","
-                            w_ISBN = "'" + i_CD + "'"
                         End If
                     End If
 
@@ -137,7 +130,7 @@ Partial Public Class frm_zTorikomiw
                     If col_登録番号 >= 0 Then
                         If tblDaityou.Rows(i)(col_登録番号) <> "" Then
                             ' 登録番号 is only inserted, never updated. Toroku_No keeps it for the
-                            ' WK_ID lookup and for the WHERE clause at 768.
+                            ' WK_ID lookup and for the WHERE clause of the Ｔ＿図書 update.
                             ins_SQL1 = ins_SQL1 + "登録番号" + ","
                             wk_SQL1 = wk_SQL1 + SqlParam(sqlql, tblDaityou.Rows(i)(col_登録番号)) + ","
                             Toroku_No = tblDaityou.Rows(i)(col_登録番号)
@@ -161,14 +154,12 @@ Partial Public Class frm_zTorikomiw
                             ins_SQL2 = ins_SQL2 + "書名" + ","
                             wk_SQL2 = wk_SQL2 + SqlParam(sqlql, tblDaityou.Rows(i)(col_書名)) + ","
                             upd_SQL = upd_SQL + "書名=" + SqlParam(sqlql, tblDaityou.Rows(i)(col_書名)) + ","
-                            BBBTSBN = tblDaityou.Rows(i)(col_書名)
                         Else
                             ins_SQL2 = ins_SQL2 + "書名" + ","
                             ' Empty text cells are stored as the literal '' without going through
                             ' SqlParam, so an overwrite blanks the stored value.
                             wk_SQL2 = wk_SQL2 + "'" + "'" + ","
                             upd_SQL = upd_SQL + "書名='',"
-                            BBBTSBN = tblDaityou.Rows(i)(col_書名)
                         End If
                     End If
                     '((( 書名かな ))) """""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""""
@@ -269,14 +260,14 @@ Partial Public Class frm_zTorikomiw
                             wk_SQL1 = wk_SQL1 + SqlParam(sqlql, WK_SYUBETU(1)) + ","
                             up_SQL1 = up_SQL1 + "媒体種別=" + SqlParam(sqlql, WK_SYUBETU(1)) + ","
                             ' Both branches assign the same value: the media code always starts a
-                            ' fresh call number and replaces whatever flg_Chk held.
-                            If Not flg_Chk = "" Then
-                                flg_Chk = WK_SYUBETU(0)
+                            ' fresh call number and replaces whatever Seikyu_No held.
+                            If Not Seikyu_No = "" Then
+                                Seikyu_No = WK_SYUBETU(0)
                             Else
-                                flg_Chk = WK_SYUBETU(0)
+                                Seikyu_No = WK_SYUBETU(0)
                             End If
                         Else
-                            ' An empty media cell leaves flg_Chk empty, so the call number then
+                            ' An empty media cell leaves Seikyu_No empty, so the call number then
                             ' starts with the classification.
                             ins_SQL1 = ins_SQL1 + "媒体種別CD" + ","
                             wk_SQL1 = wk_SQL1 + "''" + ","
@@ -300,13 +291,13 @@ Partial Public Class frm_zTorikomiw
                                 ' "913.6" gives 分類 "9".
                                 wk_SQL1 = wk_SQL1 + SqlParam(sqlql, CStr(tblDaityou.Rows(i)(col_分類記号)).Substring(0, 1)) + ","
                                 up_SQL1 = up_SQL1 + "分類=" + SqlParam(sqlql, CStr(tblDaityou.Rows(i)(col_分類記号)).Substring(0, 1)) + ","
-                                If Not flg_Chk = "" Then
+                                If Not Seikyu_No = "" Then
                                     ' The call number parts are joined with single spaces.
                                     ' Example: media code "A", classification "913", book symbol
                                     ' "ア" and volume "2" give 請求番号 "A 913 ア 2".
-                                    flg_Chk = flg_Chk + " " & tblDaityou.Rows(i)(col_分類記号)
+                                    Seikyu_No = Seikyu_No + " " & tblDaityou.Rows(i)(col_分類記号)
                                 Else
-                                    flg_Chk = tblDaityou.Rows(i)(col_分類記号)
+                                    Seikyu_No = tblDaityou.Rows(i)(col_分類記号)
                                 End If
                             Else
                                 ins_SQL1 = ins_SQL1 + "分類記号" + ","
@@ -331,10 +322,10 @@ Partial Public Class frm_zTorikomiw
                             ins_SQL1 = ins_SQL1 + "図書記号" + ","
                             wk_SQL1 = wk_SQL1 + SqlParam(sqlql, tblDaityou.Rows(i)(col_図書記号)) + ","
                             up_SQL1 = up_SQL1 + "図書記号=" + SqlParam(sqlql, tblDaityou.Rows(i)(col_図書記号)) + ","
-                            If Not flg_Chk = "" Then
-                                flg_Chk = flg_Chk + " " & tblDaityou.Rows(i)(col_図書記号)
+                            If Not Seikyu_No = "" Then
+                                Seikyu_No = Seikyu_No + " " & tblDaityou.Rows(i)(col_図書記号)
                             Else
-                                flg_Chk = tblDaityou.Rows(i)(col_図書記号)
+                                Seikyu_No = tblDaityou.Rows(i)(col_図書記号)
                             End If
 
                         Else
@@ -349,10 +340,10 @@ Partial Public Class frm_zTorikomiw
                             ins_SQL1 = ins_SQL1 + "巻冊記号" + ","
                             wk_SQL1 = wk_SQL1 + SqlParam(sqlql, tblDaityou.Rows(i)(col_巻冊記号)) + ","
                             up_SQL1 = up_SQL1 + "巻冊記号=" + SqlParam(sqlql, tblDaityou.Rows(i)(col_巻冊記号)) + ","
-                            If Not flg_Chk = "" Then
-                                flg_Chk = flg_Chk + " " & tblDaityou.Rows(i)(col_巻冊記号)
+                            If Not Seikyu_No = "" Then
+                                Seikyu_No = Seikyu_No + " " & tblDaityou.Rows(i)(col_巻冊記号)
                             Else
-                                flg_Chk = tblDaityou.Rows(i)(col_巻冊記号)
+                                Seikyu_No = tblDaityou.Rows(i)(col_巻冊記号)
                             End If
                         Else
                             ins_SQL1 = ins_SQL1 + "巻冊記号" + ","
@@ -363,10 +354,10 @@ Partial Public Class frm_zTorikomiw
 
                     ' 請求番号 is always written. An overwrite rebuilds it from the parts present in
                     ' this row and blanks it when none are present.
-                    If Not flg_Chk = "" Then
+                    If Not Seikyu_No = "" Then
                         ins_SQL1 = ins_SQL1 + "請求番号" + ","
-                        wk_SQL1 = wk_SQL1 + SqlParam(sqlql, flg_Chk) + ","
-                        up_SQL1 = up_SQL1 + "請求番号=" + SqlParam(sqlql, flg_Chk) + ","
+                        wk_SQL1 = wk_SQL1 + SqlParam(sqlql, Seikyu_No) + ","
+                        up_SQL1 = up_SQL1 + "請求番号=" + SqlParam(sqlql, Seikyu_No) + ","
                     Else
                         ins_SQL1 = ins_SQL1 + "請求番号" + ","
                         wk_SQL1 = wk_SQL1 + "''" + ","
@@ -775,7 +766,7 @@ Partial Public Class frm_zTorikomiw
                     Set_Update2 = ""
 
                     ' The last column of tblDaityou picks the path. When it is not "0", its value
-                    ' becomes the ID of a new Ｔ＿図書 row (see 747), and no Ｔ＿図書詳細 row is inserted.
+                    ' becomes the ID of a new Ｔ＿図書 row, and no Ｔ＿図書詳細 row is inserted.
                     ' When it is "0", new rows take their ID from Max_ID instead.
                     If tblDaityou.Rows(i)(tblDaityou.Columns.Count - 1) <> "0" Then
                         If rb_Up.Checked = True Then
@@ -820,11 +811,11 @@ Partial Public Class frm_zTorikomiw
                             If tblDaityou.Rows(i)(tblDaityou.Columns.Count - 2) = "1" Then
                                 w_Id = 0
                                 ' w_Id comes from WK_ID for this row's 登録番号. If the row had no
-                                ' 登録番号, Toroku_No is still the "" set at 67.
+                                ' 登録番号, Toroku_No is still the "" set at the top of the row.
                                 w_Id = WK_ID(Toroku_No)
                                 ' With rb_NoUp selected, nothing is written for this row, and the
                                 ' record already holding this 登録番号 is left as it is. Max_ID still
-                                ' advances at 796.
+                                ' advances below.
                                 If rb_NoUp.Checked = True Then
                                     '登録番号が図書テーブルに存在していたら 重複としてスルーする処理
 
@@ -862,7 +853,7 @@ Partial Public Class frm_zTorikomiw
                                 Set_Insert = "INSERT INTO Ｔ＿図書 ("
                                 Set_Insert = Set_Insert + ins_SQL1 + ",ID) VALUES("
                                 ' Max_ID is concatenated as an integer rather than passed as a
-                                ' parameter. The same value goes into Ｔ＿図書詳細 at 791, so the pair
+                                ' parameter. The same value goes into Ｔ＿図書詳細 below, so the pair
                                 ' shares one ID.
                                 Set_Insert = Set_Insert + wk_SQL1 + "," & Max_ID & ")"
                                 sqlql.CommandText = Set_Insert
@@ -884,15 +875,15 @@ Partial Public Class frm_zTorikomiw
                 Catch ex As Exception
                     ' A failing row is reported and the loop moves on to the next one. No
                     ' transaction wraps a row's statements, so any statement of this row that
-                    ' already ran stays in the database. Max_ID still advances at 801, so a later
+                    ' already ran stays in the database. Max_ID still advances here, so a later
                     ' row never reuses an ID this row may have taken.
                     MessageBox.Show(ex.ToString)
                     Max_ID = Max_ID + 1
-                    flg_Chk = ""
+                    Seikyu_No = ""
                 End Try
-                ' flg_Chk must be cleared before the next row. Otherwise a row with no media code
+                ' Seikyu_No must be cleared before the next row. Otherwise a row with no media code
                 ' would append its classification to the previous row's call number.
-                flg_Chk = ""
+                Seikyu_No = ""
 
             Next
 
