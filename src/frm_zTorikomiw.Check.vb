@@ -14,7 +14,7 @@ Partial Public Class frm_zTorikomiw
 
         Dim l As Double
 
-        Dim i, ii, ill, jj As Integer               '行数
+        Dim i, ill, jj As Integer               '行数
         Dim ErrMsg, ErrMsg2, ErrMsg3, ErrMsg4 As String    '出力するエラーメッセージ
         Dim retp As Integer         '資料番号の重複チェック
         Dim kariKazu As String = ""
@@ -269,7 +269,7 @@ Partial Public Class frm_zTorikomiw
                                 ' Adds retp to the count that the final log reports as duplicated
                                 ' registration numbers.
                                 ill = ill + retp
-                                If retp = "2" Then
+                                If retp = 2 Then
                                     oConn.Close()
                                     Me.Close()
                                 End If

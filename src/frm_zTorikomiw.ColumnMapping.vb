@@ -11,11 +11,7 @@ Partial Public Class frm_zTorikomiw
     ''' </summary>
     Private Sub DG_Zousyo_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) _
                Handles DG_Zousyo.MouseDown
-        Dim pnt As Point
-        Dim hti As DataGrid.HitTestInfo
         Dim rect As Rectangle
-        pnt = DG_Zousyo.PointToClient(Cursor.Position)
-        hti = DG_Zousyo.HitTest(pnt)
 
         grid = sender
         Dim H_test As DataGrid.HitTestInfo
@@ -123,9 +119,6 @@ Partial Public Class frm_zTorikomiw
     'タイトル行の固定化
     Private Sub chk_Midasi_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) _
               Handles chk_Midasi.CheckedChanged
-        Dim secondValues
-        Dim i As Integer = 0
-
         If chk_Midasi.Checked = True Then
             ' The first row is removed from the list and from the table together, so the list and
             ' the table rows stay index-aligned. It is kept in Midasi so that it can be put back.
@@ -147,15 +140,12 @@ Partial Public Class frm_zTorikomiw
             ' example, "ISBN,資料名," becomes "ISBN,資料名" and splits into two values. The list item
             ' keeps the untrimmed text.
             Midasi = Microsoft.VisualBasic.Left(Midasi, Len(Midasi) - 1)
-            secondValues = Split(Midasi, ",")
             ' ItemArray throws if the split gives more values than the table has columns. If it
             ' gives fewer, the remaining columns keep their defaults.
             newRow1.ItemArray = Split(Midasi, ",")
-            i = i + 1
             tblDaityou.Rows.InsertAt(newRow1, 0)
             ' The restored row is added as a new row; this marks it, and every other row, as
             ' unchanged.
-            tblDaityou.AcceptChanges()
             tblDaityou.AcceptChanges()
         End If
     End Sub
@@ -165,7 +155,6 @@ Partial Public Class frm_zTorikomiw
     ''' </summary>
     Private Sub chk_ketugou_Click(ByVal sender As Object, ByVal e As EventArgs) Handles chk_ketugou.Click
         Dim i As Integer
-        Dim Column_Count As Integer
         If chk_ketugou.Checked = True Then
             ' In the fixed layout, spreadsheet column i (A, B, C and so on) always gets the field
             ' shown beside its Case. The loop stops one short of the last table column, so that
@@ -514,11 +503,9 @@ Partial Public Class frm_zTorikomiw
                 ' shown by DG_Zousyos(n + 1). Index 0 is never tied to a table column in this
                 ' form.
                 DG_Zousyos(Column_No + 1).HeaderText = cmb_Koumoku.Text
-                DG_Zousyos(Column_No + 1).HeaderText = cmb_Koumoku.Text
                 tblDaityou.Columns.Item(Column_No).Caption = cmb_Koumoku.Text
             Else
                 cmb_Koumoku.Items.Add(tblDaityou.Columns.Item(Column_No).Caption)
-                DG_Zousyos(Column_No + 1).HeaderText = cmb_Koumoku.Text
                 DG_Zousyos(Column_No + 1).HeaderText = cmb_Koumoku.Text
                 tblDaityou.Columns.Item(Column_No).Caption = cmb_Koumoku.Text
                 cmb_Koumoku.Items.Remove(cmb_Koumoku.Text)
@@ -526,7 +513,6 @@ Partial Public Class frm_zTorikomiw
         Else
             ' The column had no field yet, so nothing is returned to the list; only a chosen name
             ' is taken out of it, never the empty entry.
-            DG_Zousyos(Column_No + 1).HeaderText = cmb_Koumoku.Text
             DG_Zousyos(Column_No + 1).HeaderText = cmb_Koumoku.Text
             tblDaityou.Columns.Item(Column_No).Caption = cmb_Koumoku.Text
             If cmb_Koumoku.Text <> "" Then cmb_Koumoku.Items.Remove(cmb_Koumoku.Text)

@@ -45,8 +45,7 @@ Partial Public Class frm_zTorikomiw
             MessageBox.Show(ex.ToString)
             If Not oDataReader Is Nothing Then oDataReader.Close()
             oConn.Close()
-            ' Under Option Strict Off the string "2" is converted to the Integer 2.
-            ZousyoJyuufuku = "2"
+            ZousyoJyuufuku = 2
             GoTo TS_END
         Finally
             If Not oDataReader Is Nothing Then oDataReader.Close()
@@ -130,7 +129,6 @@ TS_END:
         Dim ZISBN As String
 
         ZousyoISBN13 = IN_ISBN
-        IN_ISBN = IN_ISBN
         ' Hyphens are stripped only to test the digit count. Lengths other than 9, 10, 12 and 13
         ' are searched as bare digits.
         ZousyoISBN13 = ZousyoISBN13.Replace("-", "")

@@ -24,21 +24,18 @@ Partial Public Class frm_zTorikomiw
     ''' non-digit such as a hyphen throws.
     ''' </summary>
     Private Function checkDe(ByVal IN_ISBN As String) As String
-        Dim OD1 As Integer
         Dim WA As Integer
         Dim CHECK_DE As Integer
         WA = 0
-        OD1 = 1
         CHECK_DE = 0
         Dim I As Integer
-        For I = OD1 To Len(IN_ISBN)
-            If (Fix(I) Mod 2 = 0) Then
+        For I = 1 To Len(IN_ISBN)
+            If (I Mod 2 = 0) Then
                 WA = WA + IN_ISBN.Substring(I - 1, 1)
             Else
                 CHECK_DE = CHECK_DE + IN_ISBN.Substring(I - 1, 1)
             End If
         Next
-        CHECK_DE = (CHECK_DE * 1)
         WA = (WA * 3)
         Dim WB As Integer = CHECK_DE + WA
         ' Only the last decimal digit of the weighted sum is used, i.e. sum mod 10. For
@@ -56,7 +53,7 @@ Partial Public Class frm_zTorikomiw
 #Region "半角チェック"
     Private Function IsHalf(ByVal Value As String) As Boolean
 
-        Dim i As Long
+        Dim i As Integer
         Dim EncodingSJIS As Encoding = Encoding.GetEncoding("Shift_Jis")
 
         '文字列が未入力ならfalseとする（「全」角文字と判断する）
@@ -67,7 +64,7 @@ Partial Public Class frm_zTorikomiw
 
         '1文字ずつ判定する
         For i = 1 To Len(Value)
-            If EncodingSJIS.GetByteCount(Mid(Value, CInt(i), 1)) = 2 Then
+            If EncodingSJIS.GetByteCount(Mid(Value, i, 1)) = 2 Then
                 Return False      '「全」角文字を発見したとき
             End If
         Next i
@@ -79,7 +76,7 @@ Partial Public Class frm_zTorikomiw
 #Region "全角チェック"
     Private Function IsFull(ByVal Value As String) As Boolean
 
-        Dim i As Long
+        Dim i As Integer
         Dim EncodingSJIS As Encoding = Encoding.GetEncoding("Shift_Jis")
 
         '文字列が未入力ならfalseとする（「半」角文字と判断する）
@@ -90,7 +87,7 @@ Partial Public Class frm_zTorikomiw
 
         '1文字ずつ判定する
         For i = 1 To Len(Value)
-            If EncodingSJIS.GetByteCount(Mid(Value, CInt(i), 1)) = 1 Then
+            If EncodingSJIS.GetByteCount(Mid(Value, i, 1)) = 1 Then
                 Return False        '「半」角文字を発見したとき
             End If
         Next i
@@ -526,12 +523,9 @@ Partial Public Class frm_zTorikomiw
 
 #Region "[次へ]時の処理"
     Private Sub wNext()
-        Dim Rect As Rectangle
-        Dim Curpos As Point
         Dim I As Integer
         Dim Ketugou_F As Boolean
 
-        Curpos = DG_Zousyo.PointToClient(Cursor.Position)
         frmNo = 2
         Panel1.Visible = False
         Panel2.Visible = True

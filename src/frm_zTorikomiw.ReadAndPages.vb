@@ -711,11 +711,8 @@ Partial Public Class frm_zTorikomiw
 
     '次へ＞クリックイベント
     Private Sub btn_Next_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_Next.Click
-        Dim LRC As Rectangle
-        Dim pt As Point
         Dim i As Int32
 
-        pt = DG_Zousyo.PointToClient(System.Windows.Forms.Cursor.Position)
         Select Case frmNo '表示していたフレーム番号によって操作を決定
 
             Case 1

@@ -357,29 +357,16 @@ Partial Public Class frm_zTorikomiw
     Private Sub zCreate()
 
         Dim int_len As Integer
-        Dim i1 As Integer
         Dim i0 As Integer
         Dim i As Integer
 
-        Dim ii As Integer
-        Dim w_str As String
-        Dim ws_str As String
+        Dim ColName As String
 
-        i1 = 0
         i0 = 1
         i = 1
-        ii = 0
-        w_str = ""
-        ' The string holds "0". Each `ws_str + 1` adds numerically and stores the result back as
+        ' The string holds "0". Each `ColName + 1` adds numerically and stores the result back as
         ' text, so the columns are named "0", "1", "2" and so on.
-        ws_str = 0
-
-        Dim cm As SqlCommand
-        Dim cn As SqlConnection
-
-        cn = New SqlConnection
-        cm = New SqlCommand
-        cn.Close()
+        ColName = 0
 
         CreateNo()
         frmNo = 1
@@ -475,7 +462,7 @@ Partial Public Class frm_zTorikomiw
         For t = 0 To int_len - 1
 
             If Mid(sSheetName, t + 1, 1) = "," Then
-                tblDaityou.Columns.Add(New DataColumn(ws_str, Type.GetType("System.String")))
+                tblDaityou.Columns.Add(New DataColumn(ColName, Type.GetType("System.String")))
 
                 ' The style slots used are 1 to 43, so DG_Zousyos must already hold index 43.
                 ' Index 0 is never filled here.
@@ -483,7 +470,7 @@ Partial Public Class frm_zTorikomiw
 
                 DG_Zousyos(i0).HeaderText = ""
 
-                DG_Zousyos(i0).MappingName = ws_str
+                DG_Zousyos(i0).MappingName = ColName
 
                 DG_Zousyos(i0).Width = 120
 
@@ -507,13 +494,9 @@ Partial Public Class frm_zTorikomiw
 
                 i = i + 1
 
-                w_str = ""
-
                 i0 = i0 + 1
 
-                ii = t + 1
-
-                ws_str = ws_str + 1
+                ColName = ColName + 1
             Else
 
             End If

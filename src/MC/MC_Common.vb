@@ -58,7 +58,7 @@ Module Str
     ''' returns Nothing, not an empty list.
     ''' </summary>
     Public Function GetKanendo_Connection() As ArrayList
-        Dim DBARR As New ArrayList, NoARR As New ArrayList
+        Dim DBARR As New ArrayList
         Dim sqlConnection1 As New SqlClient.SqlConnection
         Dim sqlComd As New SqlClient.SqlCommand
         Dim R As SqlClient.SqlDataReader = Nothing
@@ -101,7 +101,7 @@ Module Str
         End Try
     End Function
     Public Function GetKanendo_Path() As ArrayList
-        Dim DBARR As New ArrayList, NoARR As New ArrayList
+        Dim DBARR As New ArrayList
         Dim ALL_PATH As String = SeverPath & "\Database"
         GetAllFiles(ALL_PATH, "sp_dbv50_old*", DBARR)
         Return DBARR
@@ -268,8 +268,8 @@ Module Str
 
         ElseIf IsNull(strA) = False Then
 
-            Dim IsNum As Boolean = strA.IndexOf("%") >= 0 Or strA.IndexOf("_") >= 0
-            If IsNum = True Then
+            Dim HasWildcard As Boolean = strA.IndexOf("%") >= 0 Or strA.IndexOf("_") >= 0
+            If HasWildcard = True Then
                 strWhere = " like '" + strA + "' "
             Else
                 ' strC is placed right before "=", so it only works as a prefix that forms a
@@ -373,11 +373,7 @@ Module Str
         Dim WarekiCI As New System.Globalization.CultureInfo("ja-JP", True)
         WarekiCI.DateTimeFormat.Calendar = New System.Globalization.JapaneseCalendar()
 
-        Dim sWareki As String
-        Dim Dt As DateTime = IN_SEIREKI
-        sWareki = Dt.ToString("ggyy年MM月dd日", WarekiCI)
-
-        GetWareki = sWareki
+        GetWareki = IN_SEIREKI.ToString("ggyy年MM月dd日", WarekiCI)
     End Function
     '***************************************************************************************************************
     Public Function IsNull(ByVal str As String) As Boolean
@@ -442,7 +438,7 @@ End Module
 
 Module Ctr
     Private Declare Function SystemParametersInfo Lib "user32" (ByVal uAction As UInteger, ByVal uParam As UInteger, ByVal lpvParam As String, ByVal fuWinIni As UInteger) As Boolean
-    Private SPI_SETBEEP As UInteger = Convert.ToUInt32(2)
+    Private SPI_SETBEEP As UInteger = 2
 
     '*************************************************************
     ' エンターキーで次のコントロールにフォーカスを移動
@@ -461,7 +457,7 @@ Module Ctr
             Exit Sub
         End If
         Dim bFoward As Boolean
-        Dim i, j, k As Integer
+        Dim i As Integer
         Dim oControl As Control
         If Shift = False Then
             'SHIFTキーを押していない時
@@ -496,7 +492,7 @@ Module Ctr
 
         ' SPI_SETBEEP with uParam 0 turns the system warning beep off. A fuWinIni of 0 leaves the
         ' setting unsaved in the user profile.
-        SystemParametersInfo(SPI_SETBEEP, Convert.ToUInt32(0), Nothing, Convert.ToUInt32(0))
+        SystemParametersInfo(SPI_SETBEEP, 0, Nothing, 0)
 
     End Sub
 
@@ -513,8 +509,8 @@ Module Ctr
 
             frm.SelectNextControl(frm.ActiveControl, bFoward, True, True, True)
             NextControl = frm.ActiveControl
-            Dim cal As String = NextControl.GetType.Name
-            Select Case cal
+            Dim typeName As String = NextControl.GetType.Name
+            Select Case typeName
 
                 Case "TextBox"
                     'ReadOnlyが有効なら処理したように見せる
