@@ -87,16 +87,16 @@ Partial Public Class frm_zTorikomiw
                             i_CD = i_CD.Replace("-", "")
 
                             ' A 10-digit value is an ISBN-10. Its last character is dropped from
-                            ' both copies, "978" is put in front, and the result of checkDe for
+                            ' both copies, "978" is put in front, and the result of CheckDigit for
                             ' those 12 digits is appended. Dropping the last character also
                             ' removes an X check character, which CDbl below could not convert.
                             ' Example: "4-12-345678-9" gives i_mei "412345678" and the stored
-                            ' value "978412345678" followed by checkDe("978412345678").
+                            ' value "978412345678" followed by CheckDigit("978412345678").
                             If Len(i_CD) = 10 Then
                                 i_mei = Microsoft.VisualBasic.Left(i_mei, (Microsoft.VisualBasic.Len(i_mei) - 1))
                                 i_mei = i_mei.Replace("-", "")
                                 i_CD = Microsoft.VisualBasic.Left(i_CD, (Microsoft.VisualBasic.Len(i_CD) - 1))
-                                i_CD = "978" & i_mei & checkDe("978" & i_CD)
+                                i_CD = "978" & i_mei & CheckDigit("978" & i_CD)
                                 ' Formatting here and removing the hyphens below sends the value
                                 ' through CDbl. A non-numeric string throws at this point, and the
                                 ' row is reported by the Catch.
@@ -104,7 +104,7 @@ Partial Public Class frm_zTorikomiw
 
                             ElseIf Len(i_CD) = 9 Then
                                 i_mei = i_mei.Replace("-", "")
-                                i_CD = "978" & i_mei & checkDe("978" & i_CD)
+                                i_CD = "978" & i_mei & CheckDigit("978" & i_CD)
                                 i_CD = Format(CDbl(i_CD), "###-#-######-##-#")
 
                             ElseIf Len(i_CD) = 12 Then

@@ -137,9 +137,9 @@ TS_END:
             IN_ISBN = Microsoft.VisualBasic.Left(IN_ISBN, Len(IN_ISBN) - 1)
             IN_ISBN = IN_ISBN.Replace("-", "")
             ZousyoISBN13 = Microsoft.VisualBasic.Left(ZousyoISBN13, Len(ZousyoISBN13) - 1)
-            ' checkDe's result for the twelve digits starting with 978 is appended, giving
+            ' CheckDigit's result for the twelve digits starting with 978 is appended, giving
             ' thirteen digits.
-            ZousyoISBN13 = "978" & IN_ISBN & checkDe("978" & ZousyoISBN13)
+            ZousyoISBN13 = "978" & IN_ISBN & CheckDigit("978" & ZousyoISBN13)
 
             ZISBN = ZousyoISBN13
             ' The match is exact, so only rows stored in this hyphenated layout are found, e.g.
@@ -150,13 +150,13 @@ TS_END:
         ElseIf Len(ZousyoISBN13) = 9 Then
 
             IN_ISBN = IN_ISBN.Replace("-", "")
-            ZousyoISBN13 = "978" & IN_ISBN & checkDe("978" & ZousyoISBN13)
+            ZousyoISBN13 = "978" & IN_ISBN & CheckDigit("978" & ZousyoISBN13)
             ZISBN = ZousyoISBN13
             ZousyoISBN13 = Format(CDbl(ZISBN), "###-#-######-##-#")
 
         ElseIf Len(ZousyoISBN13) = 12 Then
 
-            ZISBN = ZousyoISBN13 & checkDe(ZousyoISBN13)
+            ZISBN = ZousyoISBN13 & CheckDigit(ZousyoISBN13)
             ZousyoISBN13 = Format(CDbl(ZISBN), "###-#-######-##-#")
 
         ElseIf Len(ZousyoISBN13) = 13 Then

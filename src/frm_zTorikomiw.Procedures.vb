@@ -23,7 +23,7 @@ Partial Public Class frm_zTorikomiw
     ''' even positions weigh 3. Each character is added as a number by implicit conversion, so a
     ''' non-digit such as a hyphen throws.
     ''' </summary>
-    Private Function checkDe(ByVal IN_ISBN As String) As String
+    Private Function CheckDigit(ByVal IN_ISBN As String) As String
         Dim WA As Integer
         Dim CHECK_DE As Integer
         WA = 0
@@ -253,7 +253,7 @@ Partial Public Class frm_zTorikomiw
         If dlgPath.ShowDialog() = Windows.Forms.DialogResult.Cancel Then Exit Sub
         lbl_Path.Text = dlgPath.FileName
         Dim PathConnection As String = MC.Str.GetServerConnection() & "AttachDbFilename=" & lbl_Path.Text & ";"
-        If SerchPath(PathConnection) = True Then
+        If SearchPath(PathConnection) = True Then
             Connection = PathConnection
             zCreate()
             but_Path.Enabled = False
@@ -268,7 +268,7 @@ Partial Public Class frm_zTorikomiw
     ''' This only checks that the connection string can be opened. It returns True on success and
     ''' False on any exception.
     ''' </summary>
-    Private Function SerchPath(ByVal IN_取込み As String) As Boolean
+    Private Function SearchPath(ByVal IN_取込み As String) As Boolean
         Dim con As New SqlConnection
         Dim cmd As New SqlCommand
 
