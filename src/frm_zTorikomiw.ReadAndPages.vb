@@ -292,7 +292,7 @@ Partial Public Class frm_zTorikomiw
                                 End If
                                 If tmp.StartsWith("v ") Then
                                     ' This overwrites any volume number taken from a title "n "
-                                    ' subfield, and it is also appended to hj.
+                                    ' subfield, and it is also appended to Series.
                                     Volume = Trim(tmp.Substring(2))
                                     Volume = Volume.Replace(":", "")
                                     Volume = Volume.Replace(";", "")
