@@ -482,7 +482,7 @@ Partial Public Class frm_zTorikomiw
     End Function
 #End Region 'バイトを基に文字列をトリミングする
 
-#Region "[次へ]ボタン"
+#Region "[取込]ボタン"
     Private Sub btn_Torikomi_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btn_Torikomi.Click
         Dim cn As New SqlConnection
         Dim sFlg As Boolean = True
@@ -519,7 +519,7 @@ Partial Public Class frm_zTorikomiw
         ' wNext runs only when the connection succeeded and a file was picked.
         If sFlg = True And Not IsDisposed Then wNext()
     End Sub
-#End Region  '[次へ]ボタン
+#End Region  '[取込]ボタン
 
 #Region "[次へ]時の処理"
     Private Sub wNext()
